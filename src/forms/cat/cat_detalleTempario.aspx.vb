@@ -53,7 +53,7 @@ Partial Class forms_cat_detalleTempario
         If e.Row.RowType = DataControlRowType.DataRow Then
 
             Dim chb_habilitar As CheckBox = CType(e.Row.FindControl("chb_habilitar"), CheckBox)
-            If e.Row.DataItem("id") > 0 Then
+            If e.Row.DataItem("id") > 0 AndAlso Not e.Row.DataItem("esSoporte") Then
             Else
                 chb_habilitar.Visible = False
             End If
@@ -93,6 +93,7 @@ Partial Class forms_cat_detalleTempario
     End Sub
     Protected Sub grvLista_SelectedIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewSelectEventArgs) Handles grvLista.SelectedIndexChanging
         grvLista.SelectedIndex = e.NewSelectedIndex
+        t_str_sel_grilla = grvLista.DataKeys(e.NewSelectedIndex).Values("id") & "|False|" & grvLista.DataKeys(e.NewSelectedIndex).Values("esSoporte") & "|" & grvLista.DataKeys(e.NewSelectedIndex).Values("id_padre")
         If CBool(grvLista.DataKeys(e.NewSelectedIndex).Values("esSoporte") Or (grvLista.DataKeys(e.NewSelectedIndex).Values("id_padre") > 0)) Then
             btn_editar.Visible = False
         Else
@@ -390,6 +391,8 @@ Partial Class forms_cat_detalleTempario
                     obj_filaNueva("item") = samm_logica.Miscelanea.f_str_espacios(9) & obj_soporte("seg_cargo_cargo")
                     obj_filaNueva("cantidadTropicalizada") = obj_soporte("duracion")
                     obj_filaNueva("id_padre") = obj_soporte("id_detalletempario")
+                    obj_filaNueva("orden") = obj_row("orden")
+                    obj_filaNueva("id_catalogo") = obj_row("id_catalogo")
                     p_dtt.Rows.Add(obj_filaNueva)
                 Next
 

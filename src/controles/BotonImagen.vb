@@ -1,0 +1,5 @@
+Namespace Global.controles
+    Public Class BotonImagen
+        Inherits ImageButton
+    End Class
+End Namespace
