@@ -4,6 +4,7 @@ set -e
 PORT=${1:-8080}; FCGI_PORT=$((PORT + 1000))
 SITE="$(cd "$(dirname "$0")" && pwd)/src"
 mkdir -p "$SITE/App_Data"
+[ -f "$SITE/bin/samm_web.dll" ] || dotnet build "$SITE/sammweb.vbproj" -v q
 [ -f "$SITE/App_Data/samm.db" ] || sqlite3 "$SITE/App_Data/samm.db" < "$SITE/App_Data/samm.sql"
 T=$(mktemp -d); chmod 755 "$T"; export TMPDIR="$T"
 cat > "$T/nginx.conf" <<CONF

@@ -5,17 +5,20 @@ Imports System.Text.RegularExpressions
 ''' <summary>One person's browser: its own cookies (one session); posts the last page's form back.</summary>
 Public Class Navegador
     Private ReadOnly r_cli As HttpClient
+    Private ReadOnly r_base As Uri
     Public Property Url As Uri
     Public Property Html As String = ""
     Public Property Estado As HttpStatusCode
 
     Public Sub New(p_str_base As String)
         r_cli = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer()}) With {.Timeout = TimeSpan.FromSeconds(120)}
-        Url = New Uri(p_str_base)
+        r_base = New Uri(p_str_base)
+        Url = r_base
     End Sub
 
+    ''' <summary>GET of a URL relative to the site's root (or absolute).</summary>
     Public Function Abrir(p_str_url As String) As String
-        Return f_str_leer(r_cli.GetAsync(New Uri(Url, p_str_url)).Result)
+        Return f_str_leer(r_cli.GetAsync(New Uri(r_base, p_str_url)).Result)
     End Function
 
     ''' <summary>Posts the form like a browser; a field given Nothing is left out (an unchecked box).</summary>
