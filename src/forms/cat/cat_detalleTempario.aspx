@@ -10,7 +10,7 @@
 </asp:Content>
 
 <asp:Content ID="cnt_general" ContentPlaceHolderID="cph_general" runat="server">
-    <style>.grv_detalle input[data-id="0"]{display:none} input[type=image]{min-width:20px;min-height:20px;border:1px solid #777;background:#eee;margin:2px} input.aspNetDisabled{opacity:.35;pointer-events:none}</style>
+    <style>.grv_detalle input[data-id="0"]{display:none}</style>
     <h3><asp:Label ID="lbTitulo" runat="server" Text="Detalle del tempario" /></h3>
     <asp:Label ID="lbl_procedimientoAlmacenado" runat="server" />
 
