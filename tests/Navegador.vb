@@ -12,6 +12,7 @@ Public Class Navegador
 
     Public Sub New(p_str_base As String)
         r_cli = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer()}) With {.Timeout = TimeSpan.FromSeconds(120)}
+        r_cli.DefaultRequestHeaders.Add("User-Agent", "Mozilla/5.0")
         r_base = New Uri(p_str_base)
         Url = r_base
     End Sub
@@ -21,7 +22,7 @@ Public Class Navegador
         Return f_str_leer(r_cli.GetAsync(New Uri(r_base, p_str_url)).Result)
     End Function
 
-    ''' <summary>Posts the form like a browser; a field given Nothing is left out (an unchecked box).</summary>
+    ''' <summary>Posts the form like a browser; a field given Nothing is left out (an unchecked box); values joined by vbLf go under one name.</summary>
     Public Function Enviar(Optional campos As IDictionary(Of String, String) = Nothing, Optional boton As String = Nothing) As String
         Dim a_lst As New List(Of KeyValuePair(Of String, String))
         Dim s_agregar = Sub(n As String, v As String) a_lst.Add(New KeyValuePair(Of String, String)(n, v))
@@ -56,7 +57,11 @@ Public Class Navegador
         End If
         If campos IsNot Nothing Then
             a_lst.RemoveAll(Function(c) campos.ContainsKey(c.Key))
-            a_lst.AddRange(campos.Where(Function(c) c.Value IsNot Nothing))
+            For Each c In campos.Where(Function(x) x.Value IsNot Nothing)
+                For Each v In c.Value.Split(ChrW(10))
+                    s_agregar(c.Key, v)
+                Next
+            Next
         End If
         Dim p_str_accion = f_dic_atributos(Regex.Match(Html, "<form\b([^>]*)>", RegexOptions.IgnoreCase).Groups(1).Value).GetValueOrDefault("action", "")
         Return f_str_leer(r_cli.PostAsync(New Uri(Url, p_str_accion), New FormUrlEncodedContent(a_lst)).Result)
