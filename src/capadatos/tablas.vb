@@ -164,6 +164,10 @@ Namespace Global.capadatos.samm_datos
         Public Shared Function f_dttgui_funcionalidades(ByVal p_str_filtro As String, ByVal p_str_orden As String, ByVal p_str_columnas As String, ByVal p_str_empresa As String) As DataTable
             Return samm_base.f_dtt_consultar("gui_funcionalidad", p_str_filtro, p_str_orden, p_str_columnas, p_str_empresa)
         End Function
+        'Funcionalidades de los tipos dados que cuelgan de la funcionalidad tipo 3 (formulario) de la página, en su orden
+        Public Shared Function f_dtt_hijasPagina(ByVal p_str_pagina As String, ByVal p_str_tipos As String, ByVal p_str_columnas As String) As DataTable
+            Return samm_base.f_dtt_consultar("gui_funcionalidad", "id_tipofuncionalidad in (" & p_str_tipos & ") and id_funcionalidad in (select id from gui_funcionalidad where active = 1 and id_tipofuncionalidad = 3 and nombreControl = @p0)", "orden", p_str_columnas, "", p_str_pagina)
+        End Function
     End Class
 
     Public Class equ_equipo

@@ -31,10 +31,7 @@ Namespace Global.samm_controles
 
         'Crea los enlaces y acciones con ID fijos; su estado y sus url se aplican al mostrarse (OnPreRender)
         Public Sub s_enlazar(ByVal p_bln_registroSeleccionado As Boolean)
-            Dim r_str_pagina As String = System.IO.Path.GetFileNameWithoutExtension(Request.Path)
-            Dim r_dtt As DataTable = capadatos.samm_datos.samm_base.f_dtt_consultar("gui_funcionalidad",
-                "id_tipofuncionalidad in (4, 5) and id_funcionalidad in (select id from gui_funcionalidad where active = 1 and id_tipofuncionalidad = 3 and nombreControl = @p0)",
-                "orden", "id, funcionalidad, nombreControl, id_tipofuncionalidad, url, comando", "", r_str_pagina)
+            Dim r_dtt As DataTable = capadatos.samm_datos.gui_funcionalidad.f_dtt_hijasPagina(System.IO.Path.GetFileNameWithoutExtension(Request.Path), "4, 5", "id, funcionalidad, nombreControl, id_tipofuncionalidad, url, comando")
             plh_barra.Controls.Clear()
             m_dic_enlaces.Clear()
             For Each r_dtr As DataRow In r_dtt.Rows
@@ -68,7 +65,7 @@ Namespace Global.samm_controles
                 If a_bln_inhabilitarTodos Then
                     r_par.Key.Attributes.Remove("href")
                 Else
-                    r_par.Key.Attributes("href") = f_str_url(If(r_par.Value(0).StartsWith("~"), ResolveUrl(r_par.Value(0)), r_par.Value(0)), r_par.Value(1))
+                    r_par.Key.Attributes("href") = f_str_url(r_par.Value(0), r_par.Value(1))
                 End If
             Next
         End Sub

@@ -1,22 +1,14 @@
 Namespace Global.samm_controles
     'Lista de selección múltiple de las filas (id, a_str_campoTexto) de la tabla o vista a_str_tabla
     Public Class controles_general_busquedaAvanzadaMultiple
-        Inherits UserControl
+        Inherits controles_busquedaBase
 
         Protected WithEvents lst_lista As ListBox
 
-        Public Event seleccionar As EventHandler
-
-        Public Property a_str_tabla As String
-        Public Property a_str_campoTexto As String
-
-        Public Property a_str_filtroTemporal() As String
+        Protected Overrides ReadOnly Property p_lst_lista() As ListControl
             Get
-                Return CStr(ViewState("a_str_filtroTemporal"))
+                Return lst_lista
             End Get
-            Set(ByVal value As String)
-                ViewState("a_str_filtroTemporal") = value
-            End Set
         End Property
 
         'Ids seleccionados separados por "," ("" = ninguno)
@@ -62,23 +54,13 @@ Namespace Global.samm_controles
         End Function
 
         'Vuelve a llenar la lista conservando los seleccionados que sigan en ella
-        Public Sub s_enlazar()
+        Public Overrides Sub s_enlazar()
             Dim r_str_valor As String = ValorSeleccionado
-            Dim r_dtt As DataTable = capadatos.samm_datos.samm_base.f_dtt_consultar(a_str_tabla, If(a_str_filtroTemporal, ""), a_str_campoTexto, "id, " & a_str_campoTexto & " as texto", "")
             lst_lista.Items.Clear()
-            For Each r_dtr As DataRow In r_dtt.Rows
+            For Each r_dtr As DataRow In f_dtt_filas().Rows
                 lst_lista.Items.Add(New ListItem(r_dtr("texto").ToString, r_dtr("id").ToString))
             Next
             s_seleccionar(r_str_valor)
-        End Sub
-
-        Protected Overrides Sub OnLoad(ByVal e As EventArgs)
-            MyBase.OnLoad(e)
-            If lst_lista.Items.Count = 0 Then s_enlazar()
-        End Sub
-
-        Protected Sub lst_lista_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
-            RaiseEvent seleccionar(Me, e)
         End Sub
     End Class
 End Namespace

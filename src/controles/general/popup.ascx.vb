@@ -89,22 +89,16 @@ Namespace Global.samm_controles
             End If
         End Sub
 
-        Private Sub s_ocultar()
-            ViewState("a_bol_visible") = False
-            pnl_popup.Visible = False
-            plh_contenido.Controls.Clear()
-        End Sub
-
         Protected Sub btn_aceptar_Click(ByVal sender As Object, ByVal e As EventArgs)
             If a_str_control = "" Then
-                s_ocultar()
+                a_bol_visible = False
                 RaiseEvent aceptar(Me, New CommandEventArgs("aceptarConfirmar", a_str_parametro.Split("|"c)(0)))
                 Return
             End If
             Dim r_ctl As Control = plh_contenido.FindControl("ctl_contenido")
             Dim r_str_error As String = CStr(r_ctl.GetType.GetMethod("f_str_guardar", Type.EmptyTypes).Invoke(r_ctl, Nothing))
             If r_str_error = "" Then
-                s_ocultar()
+                a_bol_visible = False
                 RaiseEvent aceptar(Me, New CommandEventArgs("aceptar", a_str_control))
             Else
                 lbl_mensaje.Text = r_str_error
@@ -112,7 +106,7 @@ Namespace Global.samm_controles
         End Sub
 
         Protected Sub btn_cancelar_Click(ByVal sender As Object, ByVal e As EventArgs)
-            s_ocultar()
+            a_bol_visible = False
         End Sub
     End Class
 End Namespace

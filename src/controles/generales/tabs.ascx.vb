@@ -18,10 +18,7 @@ Namespace Global.samm_controles
 
         'Crea los enlaces (la página lo llama en su Init en cada petición; los ID son fijos)
         Public Sub s_enlazar()
-            Dim r_str_pagina As String = System.IO.Path.GetFileNameWithoutExtension(Request.Path)
-            Dim r_dtt As DataTable = capadatos.samm_datos.samm_base.f_dtt_consultar("gui_funcionalidad",
-                "id_tipofuncionalidad = 1 and id_funcionalidad in (select id from gui_funcionalidad where active = 1 and id_tipofuncionalidad = 3 and nombreControl = @p0)",
-                "orden", "id, funcionalidad, nombreControl", "", r_str_pagina)
+            Dim r_dtt As DataTable = capadatos.samm_datos.gui_funcionalidad.f_dtt_hijasPagina(System.IO.Path.GetFileNameWithoutExtension(Request.Path), "1", "id, funcionalidad, nombreControl")
             plh_tabs.Controls.Clear()
             For Each r_dtr As DataRow In r_dtt.Rows
                 Dim r_lnk As New LinkButton
