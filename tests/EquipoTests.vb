@@ -190,6 +190,7 @@ Public Class EquipoTests
     <Fact> ' rule: a parent company cannot create in a multi-company table
     Public Sub Regla_empresaPadreNoCreaEnTablaMultiempresa()
         Dim n = f_nav("gerente")
+        Assert.Equal(f_arr_nombres(n.Html).Length, f_int_registros(n.Html))
         Assert.Equal({False, False, True}, f_arr_habilitados(n.Html, "imbNuevo", "imbDuplicar", "imbExportar"))
         n.Enviar(Nothing, B & "imbNuevo")
         Assert.DoesNotContain(F & "btnGuardar", n.Html)

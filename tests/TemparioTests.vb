@@ -109,6 +109,8 @@ Public Class TemparioTests
         Assert.Contains(">Filtro de aceite<", c)
         Assert.DoesNotContain(">Buj", c)
         Assert.DoesNotContain(">Cambio de aceite<", c)
+        s_elegir(n, "bus_tipoCatalogo$ddl_lista", "6")
+        Assert.Contains(">Kit de mantenimiento<", f_str_lista(n, "bus_catalogo_producto"))
     End Sub
 
     ' Also versions and audit in the database, the refusal, and the validator a browser gets for the quantity
@@ -125,6 +127,10 @@ Public Class TemparioTests
             Dim h = n.Abrir(n.Url.ToString)
             Assert.Contains("RequiredFieldValidator2.controltovalidate = ""ctl00_cph_general_txtCantidad""", h)
             Assert.Matches("\$btnAgregar""[^>]*onclick=""[^""]*Page_ClientValidate", h)
+            s_elegir(n, "bus_tipoCatalogo$ddl_lista", "4")
+            Dim t = f_lst_t(n)
+            n.Enviar(D(G & CT, "1"), G & "btnAgregar")
+            Assert.Equal(t, f_lst_t(f_nav(1)))
         Finally
             s_eliminar(f_nav(1), "..Servicio de grúa", "..Kit de mantenimiento")
         End Try
@@ -163,6 +169,12 @@ Public Class TemparioTests
         n.Enviar(D(q & "txt_cantidadEstandar", "5", q & "txt_cantidadTropicalizada", "6", q & "txt_orden", "3", q & "bus_sistemaFila$ddl_lista", "2"), P & "btn_aceptar")
         Assert.Contains("..Servicio de grúa|5.00|6.00|3", f_lst_t(n))
         Assert.Contains("Frenos/OTRO/Servicio de grúa", f_lst_rutas(n))
+        f_str_agregar(n, "1", "2", "10")
+        n.Enviar(D(f_str_pre(n, "..Servicio de grúa") & "chb_habilitar", "on", f_str_pre(n, "..Camioneta 4x4") & "chb_habilitar", "on"), G & "btn_editar")
+        Dim r = Regex.Matches(n.Html, "name=""([^""]*\$)txt_cantidadEstandar""")
+        n.Enviar(D(r(0).Groups(1).Value & "txt_cantidadEstandar", "7", r(1).Groups(1).Value & "txt_cantidadEstandar", "abc"), P & "btn_aceptar")
+        Assert.Contains("mero no válido: Camioneta 4x4", n.Html)
+        Assert.Contains("..Servicio de grúa|5.00|6.00|3", f_lst_t(f_nav(2)))
     End Sub
 
     <Fact>

@@ -13,9 +13,9 @@ CREATE TABLE cat_familia(id INTEGER PRIMARY KEY AUTOINCREMENT,active INTEGER NOT
 CREATE TABLE cat_sistema(id INTEGER PRIMARY KEY AUTOINCREMENT,active INTEGER NOT NULL DEFAULT 1,id_empresa INTEGER,licencia TEXT,uid TEXT,fechaModificacion TEXT,id_usuarioModificacion INTEGER,sistema TEXT);
 CREATE TABLE seg_cargo(id INTEGER PRIMARY KEY AUTOINCREMENT,active INTEGER NOT NULL DEFAULT 1,id_empresa INTEGER,licencia TEXT,uid TEXT,fechaModificacion TEXT,id_usuarioModificacion INTEGER,cargo TEXT);
 CREATE TABLE cat_pruebachecklist(id INTEGER PRIMARY KEY AUTOINCREMENT,active INTEGER NOT NULL DEFAULT 1,id_empresa INTEGER,licencia TEXT,uid TEXT,fechaModificacion TEXT,id_usuarioModificacion INTEGER,pruebachecklist TEXT);
--- cat_catalogo_equipo_id_familia: the tempario page (type EQUIPO + family) adds it to its filter on cat_catalogo
+-- cat_catalogo_equipo_id_familia, cat_catalogo_producto_id_familia: the tempario page (type EQUIPO or PRODUCTO + family) adds them to its filter on cat_catalogo
 CREATE TABLE cat_catalogo(id INTEGER PRIMARY KEY AUTOINCREMENT,active INTEGER NOT NULL DEFAULT 1,id_empresa INTEGER,licencia TEXT,uid TEXT,fechaModificacion TEXT,id_usuarioModificacion INTEGER,catalogo TEXT,codigo TEXT,id_subtipoCatalogo INTEGER,id_familia INTEGER,id_unidad INTEGER,codigoinventario TEXT,
-  cat_catalogo_equipo_id_familia INTEGER GENERATED ALWAYS AS (id_familia) VIRTUAL);
+  cat_catalogo_equipo_id_familia INTEGER GENERATED ALWAYS AS (id_familia) VIRTUAL,cat_catalogo_producto_id_familia INTEGER GENERATED ALWAYS AS (id_familia) VIRTUAL);
 CREATE TABLE [cat_catalogo.equipo](id INTEGER PRIMARY KEY,active INTEGER NOT NULL DEFAULT 1,id_empresa INTEGER,licencia TEXT,uid TEXT,fechaModificacion TEXT,id_usuarioModificacion INTEGER);
 CREATE TABLE [cat_catalogo.tempario](id INTEGER PRIMARY KEY,active INTEGER NOT NULL DEFAULT 1,id_empresa INTEGER,licencia TEXT,uid TEXT,fechaModificacion TEXT,id_usuarioModificacion INTEGER);
 CREATE TABLE [cat_catalogo.repuesto](id INTEGER PRIMARY KEY,active INTEGER NOT NULL DEFAULT 1,id_empresa INTEGER,licencia TEXT,uid TEXT,fechaModificacion TEXT,id_usuarioModificacion INTEGER,vigente INTEGER DEFAULT 1);

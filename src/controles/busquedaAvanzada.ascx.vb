@@ -48,15 +48,16 @@ Namespace Global.samm_controles
             End Get
         End Property
 
-        Public Property ValorSeleccionado() As Integer
+        'Id elegido; Nothing cuando no hay ninguno
+        Public Property ValorSeleccionado() As Object
             Get
-                If ddl_lista.SelectedValue = "" Then Return 0
+                If ddl_lista.SelectedIndex <= 0 Then Return Nothing
                 Return CInt(ddl_lista.SelectedValue)
             End Get
-            Set(ByVal value As Integer)
+            Set(ByVal value As Object)
                 If ddl_lista.Items.Count = 0 Then s_enlazar()
                 ddl_lista.ClearSelection()
-                Dim r_itm As ListItem = ddl_lista.Items.FindByValue(value.ToString)
+                Dim r_itm As ListItem = ddl_lista.Items.FindByValue(Convert.ToString(value))
                 If r_itm IsNot Nothing Then r_itm.Selected = True
             End Set
         End Property

@@ -16,9 +16,6 @@ Public Class FormularioASPX
     End Property
 
     Public Function f_str_empresaActual(Optional ByVal p_str_tabla As String = "") As String
-        If p_str_tabla <> "" AndAlso Aplicacion.f_bol_tablaMultiempresa(p_str_tabla) Then
-            Return ""
-        End If
         Return CStr(Session("id_empresa"))
     End Function
 

@@ -130,19 +130,23 @@ Namespace Global.samm_controles
             Dim r_dbl_orden As Double
             Dim r_str_error As String
             If r_str_modo = "editar" Then
-                For Each r_row As GridViewRow In grv_detalles.Rows
-                    If Not f_bln_leerNumero(CType(r_row.FindControl("txt_cantidadEstandar"), TextBox).Text, r_dbl_cantidad) _
-                        OrElse Not f_bln_leerNumero(CType(r_row.FindControl("txt_cantidadTropicalizada"), TextBox).Text, r_dbl_tropicalizada) _
-                        OrElse Not f_bln_leerNumero(CType(r_row.FindControl("txt_orden"), TextBox).Text, r_dbl_orden) Then
-                        Return "Número no válido: " & CType(r_row.FindControl("lbl_item"), Label).Text
-                    End If
-                    Dim r_obj_detalle As New cat_detalleTempario(CInt(grv_detalles.DataKeys(r_row.RowIndex)("id")), web.f_int_usuarioActual)
-                    r_obj_detalle.a_dbl_cantidadEstandar = r_dbl_cantidad
-                    r_obj_detalle.a_dbl_cantidadTropicalizada = r_dbl_tropicalizada
-                    r_obj_detalle.a_int_orden = CInt(r_dbl_orden)
-                    r_obj_detalle.a_int_id_Sistema = CType(r_row.FindControl("bus_sistemaFila"), controles_busquedaAvanzada).ValorSeleccionado
-                    r_str_error = r_obj_detalle.f_strActualizar(Nothing)
-                    If r_str_error <> "" Then Return r_str_error
+                'Primero valida todas las filas; guarda solo si todas son válidas
+                For Each r_bln_guardar As Boolean In {False, True}
+                    For Each r_row As GridViewRow In grv_detalles.Rows
+                        If Not f_bln_leerNumero(CType(r_row.FindControl("txt_cantidadEstandar"), TextBox).Text, r_dbl_cantidad) _
+                            OrElse Not f_bln_leerNumero(CType(r_row.FindControl("txt_cantidadTropicalizada"), TextBox).Text, r_dbl_tropicalizada) _
+                            OrElse Not f_bln_leerNumero(CType(r_row.FindControl("txt_orden"), TextBox).Text, r_dbl_orden) Then
+                            Return "Número no válido: " & CType(r_row.FindControl("lbl_item"), Label).Text
+                        End If
+                        If Not r_bln_guardar Then Continue For
+                        Dim r_obj_detalle As New cat_detalleTempario(CInt(grv_detalles.DataKeys(r_row.RowIndex)("id")), web.f_int_usuarioActual)
+                        r_obj_detalle.a_dbl_cantidadEstandar = r_dbl_cantidad
+                        r_obj_detalle.a_dbl_cantidadTropicalizada = r_dbl_tropicalizada
+                        r_obj_detalle.a_int_orden = CInt(r_dbl_orden)
+                        r_obj_detalle.a_int_id_Sistema = CType(r_row.FindControl("bus_sistemaFila"), controles_busquedaAvanzada).ValorSeleccionado
+                        r_str_error = r_obj_detalle.f_strActualizar(Nothing)
+                        If r_str_error <> "" Then Return r_str_error
+                    Next
                 Next
                 Return ""
             End If

@@ -635,7 +635,7 @@ Partial Class forms_cat_detalleTempario
                     bus_catalogo.a_str_filtroTemporal &= str_filtroCatalogo
                 Else
                     If bus_familia.ValorSeleccionado > 0 Then
-                        str_filtroActividad = "cat_catalogo_producto_id_familia="
+                        str_filtroActividad = " and cat_catalogo_producto_id_familia="
                         bus_catalogo.a_str_filtroTemporal &= str_filtroActividad & bus_familia.ValorSeleccionado
                     End If
                 End If
