@@ -27,6 +27,8 @@ Public Class EquipoTests
         Assert.Equal(1, f_int_registros(n.Html))
         n.Abrir(P & "admin&qry=" & Uri.EscapeDataString("codigo='EQU-002'"))
         Assert.Equal({"Retroexcavadora"}, f_arr_nombres(n.Html))
+        Dim p_int_registros = f_int_registros(n.Abrir(P & "admin&qry=Retroexcavadora")) ' no condition: the text is no filter and reaches no SQL
+        Assert.Equal(f_int_registros(n.Abrir(P & "admin")), p_int_registros)
         n.Abrir(P & "admin&id=10")
         Assert.Equal("Camioneta 4x4", f_str_valor(n.Html, "txtCatalogo"))
         n.Abrir(P & "admin&nuevo=1")
@@ -40,6 +42,7 @@ Public Class EquipoTests
         Dim r_dic = f_dic(F & "txtCatalogo", "excava", F & "txtCodigo", "EQU-00", F & "bus_subtipo$ddl_lista", "4", F & "bus_familia$ddl_lista", "3")
         n.Enviar(r_dic, B & "imbBuscar")
         Assert.Equal({"Retroexcavadora"}, f_arr_nombres(n.Html))
+        n.Enviar(Nothing, B & "imbBuscar") ' the one record found is shown: Buscar clears the form first
         r_dic(F & "bus_familia$ddl_lista") = "1"
         n.Enviar(r_dic, B & "imbBuscar")
         Assert.Equal(0, f_int_registros(n.Html))

@@ -158,6 +158,14 @@ Public Class TemparioTests
         Dim t = f_lst_t(f_nav(2))
         Assert.DoesNotContain(t, Function(f) f.StartsWith("..Kit de mantenimiento|"))
         Assert.Contains("..Mantenimiento 5000 km|1.00|0.00|0", t)
+        f_str_agregar(n, "1", "1", "3")
+        n.Enviar(D("__EVENTTARGET", f_str_pre(n, "..Cambio de aceite") & "lnk_seleccionar"))
+        n.Enviar(Nothing, G & "btnNuevo")
+        n.Enviar(D(P & "ctl_contenido$bus_cargo$ddl_lista", "1", P & "ctl_contenido$txt_cantidad", "0.5"), P & "btn_aceptar")
+        s_eliminar(n, "...Mecánico") ' a checked support is deleted as a support
+        t = f_lst_t(f_nav(2))
+        Assert.DoesNotContain(t, Function(f) f.StartsWith("...Mecánico|"))
+        Assert.Contains(t, Function(f) f.StartsWith("..Cambio de aceite|"))
     End Sub
 
     <Fact>
@@ -175,6 +183,9 @@ Public Class TemparioTests
         n.Enviar(D(r(0).Groups(1).Value & "txt_cantidadEstandar", "7", r(1).Groups(1).Value & "txt_cantidadEstandar", "abc"), P & "btn_aceptar")
         Assert.Contains("mero no válido: Camioneta 4x4", n.Html)
         Assert.Contains("..Servicio de grúa|5.00|6.00|3", f_lst_t(f_nav(2)))
+        n = f_nav(1) ' a checked support is no detail to edit
+        n.Enviar(D(f_str_pre(n, "...Mecánico") & "chb_habilitar", "on"), G & "btn_editar")
+        Assert.DoesNotContain("txt_cantidadEstandar", n.Html)
     End Sub
 
     <Fact>

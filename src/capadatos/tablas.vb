@@ -37,8 +37,8 @@ Namespace Global.capadatos.samm_datos
             a_int_id_familia = f_obj_valor(p_dtr_fila, "cat_catalogo_equipo_id_familia")
             a_str_uid = f_obj_valor(p_dtr_fila, "uid")
         End Sub
-        Public Shared Function f_dttcat_catalogo_equipos(ByVal p_str_filtro As String, ByVal p_str_orden As String, ByVal p_str_columnas As String, ByVal p_str_empresa As String) As DataTable
-            Return f_dtt_consultar("view_cat_catalogo_equipo", p_str_filtro, p_str_orden, p_str_columnas, p_str_empresa)
+        Public Shared Function f_dttcat_catalogo_equipos(ByVal p_str_filtro As String, ByVal p_str_orden As String, ByVal p_str_columnas As String, ByVal p_str_empresa As String, ByVal ParamArray p_arr_parametros() As Object) As DataTable
+            Return f_dtt_consultar("view_cat_catalogo_equipo", p_str_filtro, p_str_orden, p_str_columnas, p_str_empresa, p_arr_parametros)
         End Function
     End Class
 

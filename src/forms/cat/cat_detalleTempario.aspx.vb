@@ -53,7 +53,7 @@ Partial Class forms_cat_detalleTempario
         If e.Row.RowType = DataControlRowType.DataRow Then
 
             Dim chb_habilitar As CheckBox = CType(e.Row.FindControl("chb_habilitar"), CheckBox)
-            If e.Row.DataItem("id") > 0 AndAlso Not e.Row.DataItem("esSoporte") Then
+            If e.Row.DataItem("id") > 0 Then
             Else
                 chb_habilitar.Visible = False
             End If
@@ -216,13 +216,19 @@ Partial Class forms_cat_detalleTempario
         Dim obj_chb As CheckBox
         Dim obj_dtk As DataKey
         Dim obj_det As cat_detalleTempario
+        Dim obj_sop As cat_soporteActividad
+        lblMensaje.Text = ""
         For Each obj_row In grvLista.Rows
             obj_chb = obj_row.FindControl("chb_habilitar")
             obj_dtk = grvLista.DataKeys(obj_row.RowIndex)
-            If obj_chb.Checked Then
+            If obj_chb.Checked AndAlso CBool(obj_dtk("esSoporte")) Then
+                obj_sop = New cat_soporteActividad(obj_dtk("id"), f_int_usuarioActual)
+                obj_sop.a_bol_active = False
+                lblMensaje.Text &= obj_sop.f_strActivar(Nothing)
+            ElseIf obj_chb.Checked Then
                 obj_det = New cat_detalleTempario(obj_dtk("id"), f_int_usuarioActual)
                 obj_det.a_bol_active = False
-                obj_det.f_strActivar(Nothing)
+                lblMensaje.Text &= obj_det.f_strActivar(Nothing)
             End If
         Next
         s_bindTodo()
@@ -421,7 +427,7 @@ Partial Class forms_cat_detalleTempario
         For Each obj_row In grvLista.Rows
             obj_chb = obj_row.FindControl("chb_habilitar")
             obj_dtk = grvLista.DataKeys(obj_row.RowIndex)
-            If obj_chb.Checked Then
+            If obj_chb.Checked AndAlso Not CBool(obj_dtk("esSoporte")) Then
                 str_cadenaSeleccionados &= obj_dtk("id") & ","
             End If
         Next
@@ -484,7 +490,7 @@ Partial Class forms_cat_detalleTempario
                 .a_int_orden = 0
                 .a_int_id_detalleTempario_padre = 0
                 lblMensaje.Text = .f_strInsertar(f_str_licencia(True), f_str_empresaActual("cat_catalogo.tempario"), Nothing)
-                Call s_agregarVersiones(.a_int_id)
+                If lblMensaje.Text = "" Then Call s_agregarVersiones(.a_int_id)
                 If lblMensaje.Text = "" Then
                     s_bindTodo()
                 End If

@@ -56,7 +56,7 @@ Partial Class frm_cat_catalogo_equipo
             ScriptManager.RegisterClientScriptInclude(Page, GetType(Page), "catalogoEquipo", "../../js/catalogo/catalogoEquipo.js?" & samm_logica.Aplicacion.f_str_version())
             ScriptManager.RegisterClientScriptInclude(Page, GetType(Page), "local", "../../js/Bodega/Localizacion.js?" & samm_logica.Aplicacion.f_str_version())
         End If
-        m_str_tabla = Split(Request.RawUrl.Split("/")(Request.RawUrl.Split("/").Length - 1), ".aspx")(0)
+        m_str_tabla = Split(Request.Path.Split("/")(Request.Path.Split("/").Length - 1), ".aspx")(0)
         Me.s_inicializarControles()
         Me.popup = Me.popupInterno
     End Sub
@@ -87,7 +87,8 @@ Partial Class frm_cat_catalogo_equipo
             a_int_idRegistroSeleccionado = 0
             Me.s_llenarInformacion()
         End If
-        Me.s_estadoInicial()
+        ' si la busqueda selecciono su unico registro, lo deja seleccionado
+        If a_int_idRegistroSeleccionado = 0 Then Me.s_estadoInicial()
     End Sub
     Protected Sub imbNuevo_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles imbNuevo.Click
         Me.s_estadoInicial()
@@ -167,40 +168,40 @@ Partial Class frm_cat_catalogo_equipo
         seg.s_setPermisos(web.f_str_rolActual())
 
         '18.06.2013 Deshabilitados todos los botones para que los que apliquen se habiliten por la seguridad
-        m_bln_puedeEliminar = seg.f_bln_tienePermiso(Split(Request.RawUrl.Split("/")(Request.RawUrl.Split("/").Length - 1), ".aspx")(0), "eliminar")
-        imbImprimir.Enabled = seg.f_bln_tienePermiso(Split(Request.RawUrl.Split("/")(Request.RawUrl.Split("/").Length - 1), ".aspx")(0), "imprimir")
-        imbExportar.Enabled = seg.f_bln_tienePermiso(Split(Request.RawUrl.Split("/")(Request.RawUrl.Split("/").Length - 1), ".aspx")(0), "exportar")
+        m_bln_puedeEliminar = seg.f_bln_tienePermiso(Split(Request.Path.Split("/")(Request.Path.Split("/").Length - 1), ".aspx")(0), "eliminar")
+        imbImprimir.Enabled = seg.f_bln_tienePermiso(Split(Request.Path.Split("/")(Request.Path.Split("/").Length - 1), ".aspx")(0), "imprimir")
+        imbExportar.Enabled = seg.f_bln_tienePermiso(Split(Request.Path.Split("/")(Request.Path.Split("/").Length - 1), ".aspx")(0), "exportar")
         imbDuplicar.ToolTip = web.f_str_textoDesdeArchivoRecurso("res_controles", "duplicar")
-        imbBuscar.Enabled = seg.f_bln_tienePermiso(Split(Request.RawUrl.Split("/")(Request.RawUrl.Split("/").Length - 1), ".aspx")(0), "buscar")
+        imbBuscar.Enabled = seg.f_bln_tienePermiso(Split(Request.Path.Split("/")(Request.Path.Split("/").Length - 1), ".aspx")(0), "buscar")
         m_obj_formulario.a_bln_puedeBuscar = imbBuscar.Enabled
         If Not IsPostBack Then
             imbImprimir.OnClientClick = "javascript: popup_ventanaNuevo('" & m_str_tabla & "','imp');return false;"
         End If
 
         If web.f_bln_empresaActualEsHoja() Then
-            imbNuevo.Enabled = seg.f_bln_tienePermiso(Split(Request.RawUrl.Split("/")(Request.RawUrl.Split("/").Length - 1), ".aspx")(0), "crear")
-            imbCompartir.Enabled = seg.f_bln_tienePermiso(Split(Request.RawUrl.Split("/")(Request.RawUrl.Split("/").Length - 1), ".aspx")(0), "compartir")
-            imbDuplicar.Enabled = seg.f_bln_tienePermiso(Split(Request.RawUrl.Split("/")(Request.RawUrl.Split("/").Length - 1), ".aspx")(0), "duplicar")
+            imbNuevo.Enabled = seg.f_bln_tienePermiso(Split(Request.Path.Split("/")(Request.Path.Split("/").Length - 1), ".aspx")(0), "crear")
+            imbCompartir.Enabled = seg.f_bln_tienePermiso(Split(Request.Path.Split("/")(Request.Path.Split("/").Length - 1), ".aspx")(0), "compartir")
+            imbDuplicar.Enabled = seg.f_bln_tienePermiso(Split(Request.Path.Split("/")(Request.Path.Split("/").Length - 1), ".aspx")(0), "duplicar")
         Else
             If Aplicacion.f_bol_tablaMultiempresa("cat_catalogo.equipo") Then
                 imbNuevo.Enabled = False
                 imbDuplicar.Enabled = False
             Else
-                imbNuevo.Enabled = seg.f_bln_tienePermiso(Split(Request.RawUrl.Split("/")(Request.RawUrl.Split("/").Length - 1), ".aspx")(0), "crear")
-                imbCompartir.Enabled = seg.f_bln_tienePermiso(Split(Request.RawUrl.Split("/")(Request.RawUrl.Split("/").Length - 1), ".aspx")(0), "compartir")
-                imbDuplicar.Enabled = seg.f_bln_tienePermiso(Split(Request.RawUrl.Split("/")(Request.RawUrl.Split("/").Length - 1), ".aspx")(0), "duplicar")
+                imbNuevo.Enabled = seg.f_bln_tienePermiso(Split(Request.Path.Split("/")(Request.Path.Split("/").Length - 1), ".aspx")(0), "crear")
+                imbCompartir.Enabled = seg.f_bln_tienePermiso(Split(Request.Path.Split("/")(Request.Path.Split("/").Length - 1), ".aspx")(0), "compartir")
+                imbDuplicar.Enabled = seg.f_bln_tienePermiso(Split(Request.Path.Split("/")(Request.Path.Split("/").Length - 1), ".aspx")(0), "duplicar")
             End If
         End If
         m_obj_formulario.a_bln_puedeCrear = imbNuevo.Enabled
         imbCompartir.OnClientClick = "javascript: popup_ventanaNuevo('" & m_str_tabla & "','com');return false;"
-        m_obj_formulario.a_bln_puedeEditar = seg.f_bln_tienePermiso(Split(Request.RawUrl.Split("/")(Request.RawUrl.Split("/").Length - 1), ".aspx")(0), "editar")
+        m_obj_formulario.a_bln_puedeEditar = seg.f_bln_tienePermiso(Split(Request.Path.Split("/")(Request.Path.Split("/").Length - 1), ".aspx")(0), "editar")
 
         If web.f_bol_formularioHorizontal() Then
             imbGirar.ImageUrl = "~/images/botones/girarV.gif"
         Else
             imbGirar.ImageUrl = "~/images/botones/girarH.gif"
         End If
-        imbAyuda.OnClientClick = "window.open('" & web.f_str_sitioWeb & "/ayuda/indice/ayuda.aspx?frm=" & Request.RawUrl.Split("/")(Request.RawUrl.Split("/").Length - 1).Split("?")(0) & " ','_blank','');return false;"
+        imbAyuda.OnClientClick = "window.open('" & web.f_str_sitioWeb & "/ayuda/indice/ayuda.aspx?frm=" & Request.Path.Split("/")(Request.Path.Split("/").Length - 1).Split("?")(0) & " ','_blank','');return false;"
 
         imbColumnas.OnClientClick = "javascript: popup_ventanaNuevo('" & m_str_tabla & "','col');return false;"
     End Sub
@@ -549,6 +550,7 @@ Partial Class frm_cat_catalogo_equipo
     Sub s_enlazarGrilla(ByVal sender As Object, ByVal e As EventArgs)
         Dim r_str_filtro As String = ""
         Dim r_dtt_catalogos As DataTable
+        Dim r_lst_valoresQry As New List(Of Object)
 
         If Not e Is Nothing AndAlso TypeOf e Is System.Web.UI.WebControls.CommandEventArgs Then
             If CType(e, System.Web.UI.WebControls.CommandEventArgs).CommandName.ToLower = "actualizagrilla" Then
@@ -578,12 +580,13 @@ Partial Class frm_cat_catalogo_equipo
         ' actualiza el scriput del boton imprimir para obtener el filtro actual
         CType(Page.Master.FindControl("upp_botones"), UpdatePanel).Update()
 
-        r_dtt_catalogos = cat_catalogo_equipo.f_dttcat_catalogo_equipos(r_str_filtro, "1", "count(*) as cuenta", web.f_str_empresaActual("cat_catalogo.equipo"))
+        f_str_filtroQry(r_lst_valoresQry)
+        r_dtt_catalogos = cat_catalogo_equipo.f_dttcat_catalogo_equipos(r_str_filtro, "1", "count(*) as cuenta", web.f_str_empresaActual("cat_catalogo.equipo"), r_lst_valoresQry.ToArray)
         griPrincipal.s_establecerCantidadTotalRegistros(r_dtt_catalogos.Rows(0)("cuenta"))
 
         r_dtt_catalogos = cat_catalogo_equipo.f_dttcat_catalogo_equipos(r_str_filtro, " fechaModificacion DESC " _
                                                                                      , samm_logica.Aplicacion.f_str_topBusquedas(r_str_filtro, griPrincipal.s_obtenerNumeroRegistros) & web.f_str_columnasGrilla("cat_catalogo.equipo", False, True, False) _
-                                                                                     , IIf(Aplicacion.f_bol_tablaMultiempresa("cat_catalogo.equipo"), web.f_str_empresaActual(), ""))
+                                                                                     , IIf(Aplicacion.f_bol_tablaMultiempresa("cat_catalogo.equipo"), web.f_str_empresaActual(), ""), r_lst_valoresQry.ToArray)
         griPrincipal.a_str_filtro = r_str_filtro
         griPrincipal.s_enlazar(r_dtt_catalogos, False)
 
@@ -672,13 +675,25 @@ Partial Class frm_cat_catalogo_equipo
             griPrincipal.a_str_filtro = "[cat_catalogo_equipo_id_subtipoCatalogo]=" & CInt(Request.QueryString("t"))
         End If
 
-        If Me.Request.QueryString("qry") <> "" Then
+        If f_str_filtroQry(New List(Of Object)) <> "" Then
             If griPrincipal.a_str_filtro <> "" Then
                 griPrincipal.a_str_filtro &= " and "
             End If
-            griPrincipal.a_str_filtro &= Me.Request.QueryString("qry")
+            griPrincipal.a_str_filtro &= f_str_filtroQry(New List(Of Object))
         End If
     End Sub
+
+    ' qry: condiciones "columna operador valor" unidas con and; la columna es solo un nombre y cada valor va como parametro @p0, @p1...
+    Private Function f_str_filtroQry(ByVal r_lst_valores As List(Of Object)) As String
+        Dim r_lst_condiciones As New List(Of String)
+        Dim r_mat As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(Me.Request.QueryString("qry") & "", "^\s*(?:(\[[\w.]+\]|[A-Za-z_]\w*)\s*(<>|<=|>=|=|<|>|like)\s*('(?:[^']|'')*'|-?\d+(?:\.\d+)?)\s*(?:\band\b\s*|$))+$", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+        For r_int_i As Integer = 0 To r_mat.Groups(1).Captures.Count - 1
+            Dim r_str_valor As String = r_mat.Groups(3).Captures(r_int_i).Value
+            r_lst_condiciones.Add(r_mat.Groups(1).Captures(r_int_i).Value & " " & r_mat.Groups(2).Captures(r_int_i).Value & " @p" & r_lst_valores.Count)
+            r_lst_valores.Add(If(r_str_valor.StartsWith("'"), r_str_valor.Substring(1, r_str_valor.Length - 2).Replace("''", "'"), CObj(Double.Parse(r_str_valor, Globalization.CultureInfo.InvariantCulture))))
+        Next
+        Return String.Join(" and ", r_lst_condiciones)
+    End Function
 
     Private Function f_int_numeroEquipos(ByVal p_int_id As Integer) As Integer
 
