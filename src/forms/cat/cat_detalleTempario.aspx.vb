@@ -490,8 +490,8 @@ Partial Class forms_cat_detalleTempario
                 .a_int_orden = 0
                 .a_int_id_detalleTempario_padre = 0
                 lblMensaje.Text = .f_strInsertar(f_str_licencia(True), f_str_empresaActual("cat_catalogo.tempario"), Nothing)
-                If lblMensaje.Text = "" Then Call s_agregarVersiones(.a_int_id)
                 If lblMensaje.Text = "" Then
+                    Call s_agregarVersiones(.a_int_id)
                     s_bindTodo()
                 End If
             End With

@@ -675,11 +675,12 @@ Partial Class frm_cat_catalogo_equipo
             griPrincipal.a_str_filtro = "[cat_catalogo_equipo_id_subtipoCatalogo]=" & CInt(Request.QueryString("t"))
         End If
 
-        If f_str_filtroQry(New List(Of Object)) <> "" Then
+        Dim r_str_filtroQry As String = f_str_filtroQry(New List(Of Object))
+        If r_str_filtroQry <> "" Then
             If griPrincipal.a_str_filtro <> "" Then
                 griPrincipal.a_str_filtro &= " and "
             End If
-            griPrincipal.a_str_filtro &= f_str_filtroQry(New List(Of Object))
+            griPrincipal.a_str_filtro &= r_str_filtroQry
         End If
     End Sub
 
