@@ -278,7 +278,7 @@ Partial Class forms_cat_detalleTempario
                 obj_row("id_tipo") = 0
             End If
             If IsDBNull(obj_row("url")) Then
-                If obj_row("id_tipo") = 4 Then
+                If obj_row("id_tipo") = samm_logica.enu_tipoCatalogo.DOCUMENTO Then
                     obj_row("url") = "./../../forms/cat/cat_catalogo_tempario.aspx?id=" & obj_row("id_catalogo")
                 Else
                     obj_row("url") = ""
@@ -556,7 +556,6 @@ Partial Class forms_cat_detalleTempario
         End If
         'Valida si se es un documento de alquiler de equipos para buscar solo los equipos que
         'se han seleccionado en el detalle del documento
-        Dim objSeleccionado As Object
         Dim int_doc_id As Integer
         Dim str_filtroEquiposAlquilados As String = "" 'Filtro que se sebe cumplir para buscar equipos alquilados
         Dim str_filtroCatalogo As String = ""
@@ -569,8 +568,7 @@ Partial Class forms_cat_detalleTempario
         If bus_catalogo.a_str_filtroTemporal IsNot Nothing AndAlso bus_catalogo.a_str_filtroTemporal.Contains("cat_catalogo_equipo_id_subtipoCatalogo") Then
             bus_catalogo.a_str_filtroTemporal = ""
         End If
-        objSeleccionado = bus_tipoCatalogo
-        Select Case CInt(objSeleccionado.valorseleccionado)
+        Select Case CInt(bus_tipoCatalogo.ValorSeleccionado)
             Case samm_logica.enu_tipoCatalogo.ACTIVIDAD
                 bus_catalogo.Visible = False
                 bus_catalogo_actividad.Visible = True
