@@ -23,12 +23,12 @@ Public Class ModuloIngreso
             r_con.ConnectionString = r_cs.ConnectionString
             r_con.Open()
             Using r_cmd = r_con.CreateCommand()
-                Dim p_str_usuario = r_ctx.Request.QueryString("usuario")
+                Dim r_str_usuario = r_ctx.Request.QueryString("usuario")
                 r_cmd.CommandText = "select id, rol, id_empresa from seg_usuario where active = 1" &
-                    If(String.IsNullOrEmpty(p_str_usuario), "", " and usuario = @usuario") & " order by id limit 1"
+                    If(String.IsNullOrEmpty(r_str_usuario), "", " and usuario = @usuario") & " order by id limit 1"
                 Dim r_par = r_cmd.CreateParameter()
                 r_par.ParameterName = "@usuario"
-                r_par.Value = If(p_str_usuario, "")
+                r_par.Value = If(r_str_usuario, "")
                 r_cmd.Parameters.Add(r_par)
                 Using r_lec = r_cmd.ExecuteReader()
                     If Not r_lec.Read() Then Return

@@ -17,7 +17,7 @@ Namespace Global.samm_controles
             End Set
         End Property
 
-        Protected MustOverride ReadOnly Property p_lst_lista() As ListControl
+        Protected MustOverride ReadOnly Property a_lst_lista() As ListControl
 
         Public MustOverride Sub s_enlazar()
 
@@ -28,7 +28,7 @@ Namespace Global.samm_controles
 
         Protected Overrides Sub OnLoad(ByVal e As EventArgs)
             MyBase.OnLoad(e)
-            If p_lst_lista.Items.Count = 0 Then s_enlazar()
+            If a_lst_lista.Items.Count = 0 Then s_enlazar()
         End Sub
 
         Protected Sub lista_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
@@ -42,7 +42,7 @@ Namespace Global.samm_controles
 
         Protected WithEvents ddl_lista As DropDownList
 
-        Protected Overrides ReadOnly Property p_lst_lista() As ListControl
+        Protected Overrides ReadOnly Property a_lst_lista() As ListControl
             Get
                 Return ddl_lista
             End Get

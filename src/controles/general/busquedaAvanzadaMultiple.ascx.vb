@@ -5,7 +5,7 @@ Namespace Global.samm_controles
 
         Protected WithEvents lst_lista As ListBox
 
-        Protected Overrides ReadOnly Property p_lst_lista() As ListControl
+        Protected Overrides ReadOnly Property a_lst_lista() As ListControl
             Get
                 Return lst_lista
             End Get

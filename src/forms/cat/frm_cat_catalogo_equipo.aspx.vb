@@ -620,14 +620,14 @@ Partial Class frm_cat_catalogo_equipo
         Me.s_removerSeleccionGrilla(Me.griPrincipal)
     End Sub
     Private Sub s_accionBarra(ByVal p_str_comando As String)
-        Dim p_obj_resources As ResourceManager
-        Dim p_str_nombreTabla As String
+        Dim r_obj_resources As ResourceManager
+        Dim r_str_nombreTabla As String
 
-        p_str_nombreTabla = Request.Url.Segments(Request.Url.Segments.Length - 2).Substring(0, 3)
-        p_obj_resources = New ResourceManager("Resources.res_etiquetas_" & p_str_nombreTabla, System.Reflection.Assembly.Load("App_GlobalResources"))
+        r_str_nombreTabla = Request.Url.Segments(Request.Url.Segments.Length - 2).Substring(0, 3)
+        r_obj_resources = New ResourceManager("Resources.res_etiquetas_" & r_str_nombreTabla, System.Reflection.Assembly.Load("App_GlobalResources"))
 
-        popup.a_str_titulo = p_obj_resources.GetString(p_str_comando.Split("|")(1))
-        popup.a_str_control = p_str_nombreTabla & "/" & p_str_comando.Split("|")(1) & ".ascx"
+        popup.a_str_titulo = r_obj_resources.GetString(p_str_comando.Split("|")(1))
+        popup.a_str_control = r_str_nombreTabla & "/" & p_str_comando.Split("|")(1) & ".ascx"
         If Me.a_int_idRegistroSeleccionado > 0 Then
             popup.a_str_parametro = Me.a_int_idRegistroSeleccionado
             popup.a_bol_visible = True
@@ -635,15 +635,15 @@ Partial Class frm_cat_catalogo_equipo
     End Sub
 
     Protected Sub popup_aceptar(ByVal sender As Object, ByVal e As EventArgs) Handles popupInterno.aceptar
-        Dim p_cat_catalogo As cat_catalogo_equipo
+        Dim r_cat_catalogo As cat_catalogo_equipo
         Dim r_str_mensajeError As String = ""
         ' se valida que sea la operacion de eliminar y se haya aceptado
         If Not e Is Nothing Then
             If CType(e, System.Web.UI.WebControls.CommandEventArgs).CommandName = "aceptarConfirmar" AndAlso CType(e, System.Web.UI.WebControls.CommandEventArgs).CommandArgument = "eliminar" Then
-                p_cat_catalogo = New cat_catalogo_equipo(web.f_int_usuarioActual())
-                p_cat_catalogo.a_int_id = Me.a_int_idRegistroSeleccionado
-                p_cat_catalogo.a_bol_active = False
-                r_str_mensajeError = p_cat_catalogo.f_strActivar(Nothing)
+                r_cat_catalogo = New cat_catalogo_equipo(web.f_int_usuarioActual())
+                r_cat_catalogo.a_int_id = Me.a_int_idRegistroSeleccionado
+                r_cat_catalogo.a_bol_active = False
+                r_str_mensajeError = r_cat_catalogo.f_strActivar(Nothing)
                 ' agrega th si es que actualizar fallo (al actualizar que es lo que se hace al eliminar lógicamente)
                 If r_str_mensajeError <> "" Then
                     Throw New Exception(r_str_mensajeError)
@@ -685,13 +685,13 @@ Partial Class frm_cat_catalogo_equipo
     End Sub
 
     ' qry: condiciones "columna operador valor" unidas con and; la columna es solo un nombre y cada valor va como parametro @p0, @p1...
-    Private Function f_str_filtroQry(ByVal r_lst_valores As List(Of Object)) As String
+    Private Function f_str_filtroQry(ByVal p_lst_valores As List(Of Object)) As String
         Dim r_lst_condiciones As New List(Of String)
         Dim r_mat As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(Me.Request.QueryString("qry") & "", "^\s*(?:(\[[\w.]+\]|[A-Za-z_]\w*)\s*(<>|<=|>=|=|<|>|like)\s*('(?:[^']|'')*'|-?\d+(?:\.\d+)?)\s*(?:\band\b\s*|$))+$", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         For r_int_i As Integer = 0 To r_mat.Groups(1).Captures.Count - 1
             Dim r_str_valor As String = r_mat.Groups(3).Captures(r_int_i).Value
-            r_lst_condiciones.Add(r_mat.Groups(1).Captures(r_int_i).Value & " " & r_mat.Groups(2).Captures(r_int_i).Value & " @p" & r_lst_valores.Count)
-            r_lst_valores.Add(If(r_str_valor.StartsWith("'"), r_str_valor.Substring(1, r_str_valor.Length - 2).Replace("''", "'"), CObj(Double.Parse(r_str_valor, Globalization.CultureInfo.InvariantCulture))))
+            r_lst_condiciones.Add(r_mat.Groups(1).Captures(r_int_i).Value & " " & r_mat.Groups(2).Captures(r_int_i).Value & " @p" & p_lst_valores.Count)
+            p_lst_valores.Add(If(r_str_valor.StartsWith("'"), r_str_valor.Substring(1, r_str_valor.Length - 2).Replace("''", "'"), CObj(Double.Parse(r_str_valor, Globalization.CultureInfo.InvariantCulture))))
         Next
         Return String.Join(" and ", r_lst_condiciones)
     End Function
