@@ -10,10 +10,10 @@ Public Class EquipoTests
     Private Const G = "ctl00$cph_grilla$griPrincipal$grv_grilla"
     Private Const B = "ctl00$cph_botones$"
     Private Const ACEPTAR = "ctl00$cph_popup$popupInterno$btn_aceptar"
-    Private ReadOnly r_sitio As Sitio
+    Private ReadOnly m_sitio As Sitio
 
     Public Sub New(p_sitio As Sitio)
-        r_sitio = p_sitio
+        m_sitio = p_sitio
     End Sub
 
     <Fact> ' E1: newest first, total count; URL parameters t, qry, id, nuevo
@@ -27,8 +27,8 @@ Public Class EquipoTests
         Assert.Equal(1, f_int_registros(n.Html))
         n.Abrir(P & "admin&qry=" & Uri.EscapeDataString("codigo='EQU-002'"))
         Assert.Equal({"Retroexcavadora"}, f_arr_nombres(n.Html))
-        Dim p_int_registros = f_int_registros(n.Abrir(P & "admin&qry=Retroexcavadora")) ' no condition: the text is no filter and reaches no SQL
-        Assert.Equal(f_int_registros(n.Abrir(P & "admin")), p_int_registros)
+        Dim r_int_registros = f_int_registros(n.Abrir(P & "admin&qry=Retroexcavadora")) ' no condition: the text is no filter and reaches no SQL
+        Assert.Equal(f_int_registros(n.Abrir(P & "admin")), r_int_registros)
         n.Abrir(P & "admin&id=10")
         Assert.Equal("Camioneta 4x4", f_str_valor(n.Html, "txtCatalogo"))
         n.Abrir(P & "admin&nuevo=1")
@@ -67,13 +67,13 @@ Public Class EquipoTests
     <Fact> ' E4: Nuevo + Guardar inserts (audit in both tables); empty name refused
     Public Sub E4_nuevo_guardaRegistro()
         Dim n = f_nav("admin")
-        Dim p_int_antes = f_int_registros(n.Html)
+        Dim r_int_antes = f_int_registros(n.Html)
         n.Enviar(Nothing, B & "imbNuevo")
         n.Enviar(Nothing, F & "btnGuardar")
         Assert.Contains("lbl_mensaje"">Ingrese el nombre del equipo", n.Html)
-        Assert.Equal(p_int_antes, f_int_registros(n.Html))
+        Assert.Equal(r_int_antes, f_int_registros(n.Html))
         n.Enviar(f_dic(F & "txtCatalogo", "H7 Nuevo", F & "txtCodigo", "H7-N", F & "bus_subtipo$ddl_lista", "4", F & "bus_familia$ddl_lista", "1"), F & "btnGuardar")
-        Assert.Equal(p_int_antes + 1, f_int_registros(n.Html))
+        Assert.Equal(r_int_antes + 1, f_int_registros(n.Html))
         Dim r_fil = f_lst_filas(n.Html)(0)
         Assert.Equal({"H7 Nuevo", "H7-N", "Maquinaria pesada", "Preventivo"}, {r_fil(3), r_fil(4), r_fil(6), r_fil(7)})
         Assert.Equal("H7 Nuevo", f_str_info(n.Html, "Equipo"))
@@ -100,10 +100,10 @@ Public Class EquipoTests
         Dim n = f_nav("admin")
         s_crear(n, "H7 Editar")
         n.Abrir(P & "admin")
-        Dim p_int_antes = f_int_registros(n.Html)
+        Dim r_int_antes = f_int_registros(n.Html)
         s_seleccionar(n, "H7 Editar")
         n.Enviar(f_dic(F & "txtCatalogo", "H7 Editado", F & "bus_familia$ddl_lista", "2"), F & "btnGuardar")
-        Assert.Equal(p_int_antes, f_int_registros(n.Html))
+        Assert.Equal(r_int_antes, f_int_registros(n.Html))
         Assert.Contains("H7 Editado", f_arr_nombres(n.Html))
         Assert.DoesNotContain("H7 Editar", f_arr_nombres(n.Html))
         Assert.Equal("Correctivo", f_lst_filas(n.Html)(0)(7))
@@ -114,13 +114,13 @@ Public Class EquipoTests
         Dim n = f_nav("admin")
         s_crear(n, "H7 Borrar")
         n.Abrir(P & "admin")
-        Dim p_int_antes = f_int_registros(n.Html)
+        Dim r_int_antes = f_int_registros(n.Html)
         s_seleccionar(n, "H7 Borrar")
         n.Enviar(Nothing, B & "imbEliminar")
         Assert.Contains("Desea eliminar el registro", n.Html)
-        Assert.Equal(p_int_antes, f_int_registros(n.Html))
+        Assert.Equal(r_int_antes, f_int_registros(n.Html))
         n.Enviar(Nothing, ACEPTAR)
-        Assert.Equal(p_int_antes - 1, f_int_registros(n.Html))
+        Assert.Equal(r_int_antes - 1, f_int_registros(n.Html))
         Assert.DoesNotContain("H7 Borrar", f_arr_nombres(n.Abrir(P & "admin")))
     End Sub
 
@@ -146,8 +146,8 @@ Public Class EquipoTests
         n.Abrir(P & "admin")
         Dim r_pag1 = f_arr_nombres(n.Html)
         Assert.Equal(10, r_pag1.Length)
-        Dim p_int_ultima = Regex.Matches(n.Html, "Page\$(\d+)").Max(Function(m) CInt(m.Groups(1).Value))
-        f_str_postback(n, "Page$" & p_int_ultima)
+        Dim r_int_ultima = Regex.Matches(n.Html, "Page\$(\d+)").Max(Function(m) CInt(m.Groups(1).Value))
+        f_str_postback(n, "Page$" & r_int_ultima)
         Assert.Empty(f_arr_nombres(n.Html).Intersect(r_pag1))
         Assert.Equal("Camioneta 4x4", f_arr_nombres(n.Html).Last())
         s_seleccionar(n, "Camioneta 4x4")
@@ -170,8 +170,8 @@ Public Class EquipoTests
     Public Sub E11_tabsYBarra_segunFuncionalidad()
         Dim n = f_nav("admin")
         Assert.Matches("<a id=""[^""]*lnk_tab2"" class=""aspNetDisabled"">General</a>", n.Html)
-        For Each p_str_enlace In {"Ver equipos", "Serializar", "Archivos", "Precios"}
-            Assert.Matches("<a id=""[^""]*ctl_barra\d"" class=""aspNetDisabled"">" & p_str_enlace & "</a>", n.Html)
+        For Each r_str_enlace In {"Ver equipos", "Serializar", "Archivos", "Precios"}
+            Assert.Matches("<a id=""[^""]*ctl_barra\d"" class=""aspNetDisabled"">" & r_str_enlace & "</a>", n.Html)
         Next
         s_seleccionar(n, "Retroexcavadora")
         Assert.Contains("href=""../../forms/equ/frm_equ_equipo.aspx?ce=11"">Ver equipos", n.Html)
@@ -220,7 +220,7 @@ Public Class EquipoTests
     End Sub
 
     Private Function f_nav(p_str_usuario As String) As Navegador
-        Dim n As New Navegador(r_sitio.Url)
+        Dim n As New Navegador(m_sitio.Url)
         n.Abrir(P & p_str_usuario)
         Return n
     End Function
@@ -240,9 +240,9 @@ Public Class EquipoTests
                 Assert.Equal(p_str_nombre, f_str_valor(n.Html, "txtCatalogo"))
                 Return
             End If
-            Dim p_str_pag = Regex.Matches(n.Html, "Page\$(\d+)&#39;").Select(Function(m) m.Groups(1).Value).FirstOrDefault(Function(v) r_vistas.Add(v))
-            Assert.True(p_str_pag IsNot Nothing, "no row " & p_str_nombre)
-            f_str_postback(n, "Page$" & p_str_pag)
+            Dim r_str_pag = Regex.Matches(n.Html, "Page\$(\d+)&#39;").Select(Function(m) m.Groups(1).Value).FirstOrDefault(Function(v) r_vistas.Add(v))
+            Assert.True(r_str_pag IsNot Nothing, "no row " & p_str_nombre)
+            f_str_postback(n, "Page$" & r_str_pag)
         Loop
     End Sub
 
@@ -289,8 +289,8 @@ Public Class EquipoTests
     End Function
 
     Private Shared Function f_str_sql(p_str_consulta As String) As String
-        Dim p_str_bd = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "../../../../src/App_Data/samm.db"))
-        Using r_pro = Process.Start(New ProcessStartInfo("sqlite3", {p_str_bd, p_str_consulta}) With {.RedirectStandardOutput = True})
+        Dim r_str_bd = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "../../../../src/App_Data/samm.db"))
+        Using r_pro = Process.Start(New ProcessStartInfo("sqlite3", {r_str_bd, p_str_consulta}) With {.RedirectStandardOutput = True})
             Return r_pro.StandardOutput.ReadToEnd().Trim()
         End Using
     End Function

@@ -7,14 +7,14 @@ Imports Xunit
 <Collection("sitio")>
 Public Class TemparioTests
     Private Const G = "ctl00$cph_general$", P = "ctl00$cph_popup$popup1$", RE = "El elemento ya está en el tempario", CE = "txtCantidadFabricante", CT = "txtCantidad", CO = "txtOrden"
-    Private ReadOnly r_sit As Sitio
+    Private ReadOnly m_sit As Sitio
 
     Public Sub New(p_sit As Sitio)
-        r_sit = p_sit
+        m_sit = p_sit
     End Sub
 
     Private Function f_nav(ct As Integer, Optional u As String = "admin") As Navegador
-        Dim n As New Navegador(r_sit.Url)
+        Dim n As New Navegador(m_sit.Url)
         n.Abrir($"forms/cat/cat_detalleTempario.aspx?ct={ct}&usuario={u}")
         Return n
     End Function
