@@ -16,8 +16,8 @@ Public Class EquipoTests
         m_sitio = p_sitio
     End Sub
 
-    <Fact> ' E1: newest first, total count; URL parameters t, qry, id, nuevo
-    Public Sub E1_abrir_grillaYParametrosUrl()
+    <Fact> ' newest first, total count; URL parameters t, qry, id, nuevo
+    Public Sub Abrir_grillaYParametrosUrl()
         Dim n = f_nav("admin")
         Dim r_fechas = f_lst_filas(n.Html).Select(Function(c) c(2)).ToList()
         Assert.Equal(Math.Min(f_int_registros(n.Html), 10), r_fechas.Count)
@@ -36,8 +36,8 @@ Public Class EquipoTests
         Assert.Contains(F & "btnGuardar", n.Html)
     End Sub
 
-    <Fact> ' E2: Buscar filters by name, code, subtype and family
-    Public Sub E2_buscar_porCamposDelFormulario()
+    <Fact> ' Buscar filters by name, code, subtype and family
+    Public Sub Buscar_porCamposDelFormulario()
         Dim n = f_nav("admin")
         Dim r_dic = f_dic(F & "txtCatalogo", "excava", F & "txtCodigo", "EQU-00", F & "bus_subtipo$ddl_lista", "4", F & "bus_familia$ddl_lista", "3")
         n.Enviar(r_dic, B & "imbBuscar")
@@ -48,8 +48,8 @@ Public Class EquipoTests
         Assert.Equal(0, f_int_registros(n.Html))
     End Sub
 
-    <Fact> ' E3: a selected row fills form and info panel; Eliminar on for a plain record
-    Public Sub E3_seleccionar_formularioEInformacion()
+    <Fact> ' a selected row fills form and info panel; Eliminar on for a plain record
+    Public Sub Seleccionar_formularioEInformacion()
         Dim n = f_nav("admin")
         s_seleccionar(n, "Camioneta 4x4")
         Assert.Equal("EQU-001", f_str_valor(n.Html, "txtCodigo"))
@@ -64,8 +64,8 @@ Public Class EquipoTests
         Assert.Equal({True}, f_arr_habilitados(n.Html, "imbEliminar"))
     End Sub
 
-    <Fact> ' E4: Nuevo + Guardar inserts (audit in both tables); empty name refused
-    Public Sub E4_nuevo_guardaRegistro()
+    <Fact> ' Nuevo + Guardar inserts (audit in both tables); empty name refused
+    Public Sub Nuevo_guardaRegistro()
         Dim n = f_nav("admin")
         Dim r_int_antes = f_int_registros(n.Html)
         n.Enviar(Nothing, B & "imbNuevo")
@@ -81,8 +81,8 @@ Public Class EquipoTests
             "and c.fechaModificacion > date('now', '-2 day') from cat_catalogo c join [cat_catalogo.equipo] e on e.id = c.id where c.catalogo = 'H7 Nuevo'"))
     End Sub
 
-    <Fact> ' E5: Duplicar keeps the fields and saves a new record
-    Public Sub E5_duplicar_creaCopia()
+    <Fact> ' Duplicar keeps the fields and saves a new record
+    Public Sub Duplicar_creaCopia()
         Dim n = f_nav("admin")
         s_seleccionar(n, "Retroexcavadora")
         n.Enviar(Nothing, B & "imbDuplicar")
@@ -95,8 +95,8 @@ Public Class EquipoTests
         Assert.Equal({"Retroexcavadora"}, f_arr_nombres(n.Html))
     End Sub
 
-    <Fact> ' E6: edit a selected record and save it in place
-    Public Sub E6_editar_actualizaRegistro()
+    <Fact> ' edit a selected record and save it in place
+    Public Sub Editar_actualizaRegistro()
         Dim n = f_nav("admin")
         s_crear(n, "H7 Editar")
         n.Abrir(P & "admin")
@@ -109,8 +109,8 @@ Public Class EquipoTests
         Assert.Equal("Correctivo", f_lst_filas(n.Html)(0)(7))
     End Sub
 
-    <Fact> ' E7: Eliminar asks; Aceptar removes the record
-    Public Sub E7_eliminar_conConfirmacion()
+    <Fact> ' Eliminar asks; Aceptar removes the record
+    Public Sub Eliminar_conConfirmacion()
         Dim n = f_nav("admin")
         s_crear(n, "H7 Borrar")
         n.Abrir(P & "admin")
@@ -124,8 +124,8 @@ Public Class EquipoTests
         Assert.DoesNotContain("H7 Borrar", f_arr_nombres(n.Abrir(P & "admin")))
     End Sub
 
-    <Fact> ' E8: Girar swaps vertical and horizontal layouts
-    Public Sub E8_girar_cambiaDisposicion()
+    <Fact> ' Girar swaps vertical and horizontal layouts
+    Public Sub Girar_cambiaDisposicion()
         Dim n = f_nav("admin")
         Assert.Contains("girarH.gif", n.Html)
         n.Enviar(Nothing, B & "imbGirar")
@@ -137,8 +137,8 @@ Public Class EquipoTests
         Assert.Matches("name=""" & Regex.Escape(F) & "txtCatalogo""[^>]*width:95%", n.Html)
     End Sub
 
-    <Fact> ' E9: pages of 10 and column sort, clearing the selection
-    Public Sub E9_ordenarYPaginar()
+    <Fact> ' pages of 10 and column sort, clearing the selection
+    Public Sub OrdenarYPaginar()
         Dim n = f_nav("admin")
         For i = f_int_registros(n.Html) To 10
             s_crear(n, "H7 Pagina " & i)
@@ -158,16 +158,16 @@ Public Class EquipoTests
         Assert.Equal("Retroexcavadora", f_arr_nombres(n.Html)(0))
     End Sub
 
-    <Fact> ' E10: a leaf company's administrator gets every button of the role
-    Public Sub E10_permisos_administradorEmpresaHoja()
+    <Fact> ' a leaf company's administrator gets every button of the role
+    Public Sub Permisos_administradorEmpresaHoja()
         Dim n = f_nav("admin")
         Assert.DoesNotContain(False, f_arr_habilitados(n.Html, "imbNuevo", "imbDuplicar", "imbBuscar", "imbImprimir", "imbCompartir", "imbExportar"))
         s_seleccionar(n, f_arr_nombres(n.Html)(0))
         Assert.Contains(F & "btnGuardar", n.Html)
     End Sub
 
-    <Fact> ' E11: tab and toolbar links of gui_funcionalidad follow the selected record
-    Public Sub E11_tabsYBarra_segunFuncionalidad()
+    <Fact> ' tab and toolbar links of gui_funcionalidad follow the selected record
+    Public Sub TabsYBarra_segunFuncionalidad()
         Dim n = f_nav("admin")
         Assert.Matches("<a id=""[^""]*lnk_tab2"" class=""aspNetDisabled"">General</a>", n.Html)
         For Each r_str_enlace In {"Ver equipos", "Serializar", "Archivos", "Precios"}

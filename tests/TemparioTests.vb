@@ -3,7 +3,7 @@ Imports System.Net
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-''' <summary>Tempario page: T1-T9, then rules. Tempario 1 is put back; on tempario 2 each test adds its own items.</summary>
+''' <summary>Tempario page: one test a job, then rules. Tempario 1 is put back; on tempario 2 each test adds its own items.</summary>
 <Collection("sitio")>
 Public Class TemparioTests
     Private Const G = "ctl00$cph_general$", P = "ctl00$cph_popup$popup1$", RE = "El elemento ya está en el tempario", CE = "txtCantidadFabricante", CT = "txtCantidad", CO = "txtOrden"
@@ -85,7 +85,7 @@ Public Class TemparioTests
     End Function
 
     <Fact>
-    Public Sub T1_Abrir()
+    Public Sub Abrir()
         Dim n = f_nav(1)
         Assert.Matches(">Mantenimiento 5000 km</a>.*>TMP-001<", n.Html)
         Assert.Contains("Elementos: 6 - Horas estándar: 11.50 - Horas tropicalizadas: 13.00", n.Html)
@@ -97,7 +97,7 @@ Public Class TemparioTests
     End Sub
 
     <Fact>
-    Public Sub T2_TipoYFamilia()
+    Public Sub TipoYFamilia()
         Dim n = f_nav(2)
         s_elegir(n, "bus_familia$ddl_lista", "1")
         Dim c = f_str_lista(n, "bus_catalogo")
@@ -115,7 +115,7 @@ Public Class TemparioTests
 
     ' Also versions and audit in the database, the refusal, and the validator a browser gets for the quantity
     <Fact>
-    Public Sub T3_Agregar()
+    Public Sub Agregar()
         Dim n = f_nav(1)
         Try
             Assert.Equal("", f_str_agregar(n, "2", "3", "12", "13"))
@@ -137,7 +137,7 @@ Public Class TemparioTests
     End Sub
 
     <Fact>
-    Public Sub T4_Aceptar()
+    Public Sub Aceptar()
         Try
             Dim n = f_nav(1)
             s_aceptar(n, "...Electricista", CT, "1.75", "..Filtro de aceite", CE, "3", "..Filtro de aceite", CO, "5")
@@ -151,7 +151,7 @@ Public Class TemparioTests
     End Sub
 
     <Fact>
-    Public Sub T5_Eliminar()
+    Public Sub Eliminar()
         Dim n = f_nav(2)
         f_str_agregar(n, "0", "1", "13", "1")
         s_eliminar(n, "..Kit de mantenimiento")
@@ -169,7 +169,7 @@ Public Class TemparioTests
     End Sub
 
     <Fact>
-    Public Sub T6_EditarEnPopup()
+    Public Sub EditarEnPopup()
         Dim n = f_nav(2)
         f_str_agregar(n, "1", "2", "12")
         n.Enviar(D(f_str_pre(n, "..Servicio de grúa") & "chb_habilitar", "on"), G & "btn_editar")
@@ -189,7 +189,7 @@ Public Class TemparioTests
     End Sub
 
     <Fact>
-    Public Sub T7_SoporteEnPopup()
+    Public Sub SoporteEnPopup()
         Dim n = f_nav(2)
         f_str_agregar(n, "2", "1", "4")
         n.Enviar(D("__EVENTTARGET", f_str_pre(n, "..Revisión de frenos") & "lnk_seleccionar"))
@@ -200,7 +200,7 @@ Public Class TemparioTests
     End Sub
 
     <Fact>
-    Public Sub T8_Checklist()
+    Public Sub Checklist()
         Dim n = f_nav(2)
         f_str_agregar(n, "0", "1", "2")
         s_elegir(n, "bus_pruebaCheckList$ddl_lista", "2")
@@ -209,7 +209,7 @@ Public Class TemparioTests
     End Sub
 
     <Fact>
-    Public Sub T9_MostrarOcultarAgregar()
+    Public Sub MostrarOcultarAgregar()
         Dim n = f_nav(2), a = "id=""ctl00_cph_general_tbl_agregarCatalogo"""
         Assert.Contains(a, n.Html)
         s_elegir(n, "lnkTipoCatalogo", Nothing)
