@@ -19,7 +19,7 @@ Public Class TemparioTests
         Return n
     End Function
 
-    Private Function D(ParamArray c() As String) As Dictionary(Of String, String)
+    Private Function f_dic(ParamArray c() As String) As Dictionary(Of String, String)
         Return Enumerable.Range(0, c.Length \ 2).ToDictionary(Function(i) c(2 * i), Function(i) c(2 * i + 1))
     End Function
 
@@ -52,13 +52,13 @@ Public Class TemparioTests
     End Function
 
     Private Function f_str_agregar(n As Navegador, sis As String, cant As String, ParamArray ids() As String) As String
-        Dim r = D(G & "bus_sistema$ddl_lista", sis, G & CT, cant, G & "bus_catalogo$lst_lista", String.Join(vbLf, ids))
+        Dim r = f_dic(G & "bus_sistema$ddl_lista", sis, G & CT, cant, G & "bus_catalogo$lst_lista", String.Join(vbLf, ids))
         n.Enviar(r, G & "btnAgregar")
         Return Regex.Match(n.Html, "_lblMensaje""[^>]*>([^<]*)<").Groups(1).Value
     End Function
 
     Private Sub s_elegir(n As Navegador, l As String, v As String)
-        n.Enviar(D("__EVENTTARGET", G & l, G & l, v))
+        n.Enviar(f_dic("__EVENTTARGET", G & l, G & l, v))
     End Sub
 
     Private Sub s_eliminar(n As Navegador, ParamArray t() As String)
@@ -129,7 +129,7 @@ Public Class TemparioTests
             Assert.Matches("\$btnAgregar""[^>]*onclick=""[^""]*Page_ClientValidate", h)
             s_elegir(n, "bus_tipoCatalogo$ddl_lista", "4")
             Dim t = f_lst_t(n)
-            n.Enviar(D(G & CT, "1"), G & "btnAgregar")
+            n.Enviar(f_dic(G & CT, "1"), G & "btnAgregar")
             Assert.Equal(t, f_lst_t(f_nav(1)))
         Finally
             s_eliminar(f_nav(1), "..Servicio de grúa", "..Kit de mantenimiento")
@@ -159,9 +159,9 @@ Public Class TemparioTests
         Assert.DoesNotContain(t, Function(f) f.StartsWith("..Kit de mantenimiento|"))
         Assert.Contains("..Mantenimiento 5000 km|1.00|0.00|0", t)
         f_str_agregar(n, "1", "1", "3")
-        n.Enviar(D("__EVENTTARGET", f_str_pre(n, "..Cambio de aceite") & "lnk_seleccionar"))
+        n.Enviar(f_dic("__EVENTTARGET", f_str_pre(n, "..Cambio de aceite") & "lnk_seleccionar"))
         n.Enviar(Nothing, G & "btnNuevo")
-        n.Enviar(D(P & "ctl_contenido$bus_cargo$ddl_lista", "1", P & "ctl_contenido$txt_cantidad", "0.5"), P & "btn_aceptar")
+        n.Enviar(f_dic(P & "ctl_contenido$bus_cargo$ddl_lista", "1", P & "ctl_contenido$txt_cantidad", "0.5"), P & "btn_aceptar")
         s_eliminar(n, "...Mecánico") ' a checked support is deleted as a support
         t = f_lst_t(f_nav(2))
         Assert.DoesNotContain(t, Function(f) f.StartsWith("...Mecánico|"))
@@ -172,19 +172,19 @@ Public Class TemparioTests
     Public Sub EditarEnPopup()
         Dim n = f_nav(2)
         f_str_agregar(n, "1", "2", "12")
-        n.Enviar(D(f_str_pre(n, "..Servicio de grúa") & "chb_habilitar", "on"), G & "btn_editar")
+        n.Enviar(f_dic(f_str_pre(n, "..Servicio de grúa") & "chb_habilitar", "on"), G & "btn_editar")
         Dim q = Regex.Match(n.Html, "name=""([^""]*\$)txt_cantidadEstandar""").Groups(1).Value
-        n.Enviar(D(q & "txt_cantidadEstandar", "5", q & "txt_cantidadTropicalizada", "6", q & "txt_orden", "3", q & "bus_sistemaFila$ddl_lista", "2"), P & "btn_aceptar")
+        n.Enviar(f_dic(q & "txt_cantidadEstandar", "5", q & "txt_cantidadTropicalizada", "6", q & "txt_orden", "3", q & "bus_sistemaFila$ddl_lista", "2"), P & "btn_aceptar")
         Assert.Contains("..Servicio de grúa|5.00|6.00|3", f_lst_t(n))
         Assert.Contains("Frenos/OTRO/Servicio de grúa", f_lst_rutas(n))
         f_str_agregar(n, "1", "2", "10")
-        n.Enviar(D(f_str_pre(n, "..Servicio de grúa") & "chb_habilitar", "on", f_str_pre(n, "..Camioneta 4x4") & "chb_habilitar", "on"), G & "btn_editar")
+        n.Enviar(f_dic(f_str_pre(n, "..Servicio de grúa") & "chb_habilitar", "on", f_str_pre(n, "..Camioneta 4x4") & "chb_habilitar", "on"), G & "btn_editar")
         Dim r = Regex.Matches(n.Html, "name=""([^""]*\$)txt_cantidadEstandar""")
-        n.Enviar(D(r(0).Groups(1).Value & "txt_cantidadEstandar", "7", r(1).Groups(1).Value & "txt_cantidadEstandar", "abc"), P & "btn_aceptar")
+        n.Enviar(f_dic(r(0).Groups(1).Value & "txt_cantidadEstandar", "7", r(1).Groups(1).Value & "txt_cantidadEstandar", "abc"), P & "btn_aceptar")
         Assert.Contains("mero no válido: Camioneta 4x4", n.Html)
         Assert.Contains("..Servicio de grúa|5.00|6.00|3", f_lst_t(f_nav(2)))
         n = f_nav(1) ' a checked support is no detail to edit
-        n.Enviar(D(f_str_pre(n, "...Mecánico") & "chb_habilitar", "on"), G & "btn_editar")
+        n.Enviar(f_dic(f_str_pre(n, "...Mecánico") & "chb_habilitar", "on"), G & "btn_editar")
         Assert.DoesNotContain("txt_cantidadEstandar", n.Html)
     End Sub
 
@@ -192,9 +192,9 @@ Public Class TemparioTests
     Public Sub SoporteEnPopup()
         Dim n = f_nav(2)
         f_str_agregar(n, "2", "1", "4")
-        n.Enviar(D("__EVENTTARGET", f_str_pre(n, "..Revisión de frenos") & "lnk_seleccionar"))
+        n.Enviar(f_dic("__EVENTTARGET", f_str_pre(n, "..Revisión de frenos") & "lnk_seleccionar"))
         n.Enviar(Nothing, G & "btnNuevo")
-        n.Enviar(D(P & "ctl_contenido$bus_cargo$ddl_lista", "2", P & "ctl_contenido$txt_cantidad", "0.5"), P & "btn_aceptar")
+        n.Enviar(f_dic(P & "ctl_contenido$bus_cargo$ddl_lista", "2", P & "ctl_contenido$txt_cantidad", "0.5"), P & "btn_aceptar")
         Dim t = f_lst_t(n)
         Assert.Equal("...Electricista||0.50|0", t(t.FindIndex(Function(f) f.StartsWith("..Revisión de frenos|")) + 1))
     End Sub
