@@ -114,12 +114,12 @@ Namespace Global.samm_controles
             End If
         End Sub
 
-        Private Shared Function f_bln_leerNumero(ByVal p_str_texto As String, ByRef r_dbl_valor As Double) As Boolean
+        Private Shared Function f_bln_leerNumero(ByVal p_str_texto As String, ByRef p_dbl_valor As Double) As Boolean
             If p_str_texto.Trim = "" Then
-                r_dbl_valor = 0
+                p_dbl_valor = 0
                 Return True
             End If
-            Return Double.TryParse(p_str_texto, NumberStyles.Number, CultureInfo.CurrentCulture, r_dbl_valor)
+            Return Double.TryParse(p_str_texto, NumberStyles.Number, CultureInfo.CurrentCulture, p_dbl_valor)
         End Function
 
         '"" = guardado; si no, el texto del error
